@@ -42,4 +42,17 @@ Partial Friend NotInheritable Class MySettings
 End Class
 
 Namespace My
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+    Friend Module MySettingsProperty
+        
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.AddinGenerator.MySettings
+            Get
+                Return Global.AddinGenerator.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
