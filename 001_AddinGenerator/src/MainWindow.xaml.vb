@@ -101,7 +101,7 @@ Public Class MainWindow
         Using dlg As New Forms.OpenFileDialog
             dlg.Filter = "CustomWorks Profiles (*.cwpx)|*.cwpx"
 
-            If String.IsNullOrEmpty(TargetDirectoryTextBox.Text) Then
+            If Not String.IsNullOrEmpty(FilenameTextBox.Text) Then
                 dlg.FileName = FilenameTextBox.Text
             End If
 

@@ -21,10 +21,11 @@ Partial Class Application
             Dim args() As String = Environment.GetCommandLineArgs()
 
             ' Index 0 holds this program's own path, so the first user argument is at index 1. Any
-            ' further arguments are dropped.
+            ' further arguments are dropped. It is quoted so that a path with spaces stays one
+            ' argument.
             If args.Count > 1 Then
 
-                strArgs = args(1)
+                strArgs = """" & args(1) & """"
 
             End If
 
